@@ -136,4 +136,9 @@ Public Class Manage
         End If
         Response.Redirect("~/Account/Manage" & message)
     End Sub
+
+    ' The data source works on this page, as model binding did.
+    Protected Sub loginsSource_ObjectCreating(sender As Object, e As ObjectDataSourceEventArgs)
+        e.ObjectInstance = Me
+    End Sub
 End Class

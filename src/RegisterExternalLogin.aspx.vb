@@ -38,6 +38,20 @@ Public Class RegisterExternalLogin
             Response.Redirect("/Account/Login")
         End If
 
+        Dim identity = Await Context.GetExternalIdentity()
+        If identity Is Nothing Then
+            Response.Redirect("/Account/Login")
+        End If
+        ProviderAccountKey = identity.FindFirst(ClaimTypes.NameIdentifier).Value
+
+        ' An external account that already has a login here signs straight in to its user.
+        Dim userId = IdentityConfig.Logins.GetUserId(ProviderName, ProviderAccountKey)
+        If userId IsNot Nothing Then
+            IdentityConfig.SignIn(Context, userId, New Claim() {}, False)
+            IdentityConfig.RedirectToReturnUrl(Request.QueryString("ReturnUrl"), Response)
+        Else
+            userName.Text = identity.Name
+        End If
     End Function
 
     ''' <summary>
@@ -66,7 +80,11 @@ Public Class RegisterExternalLogin
     End Sub
 
     Private Async Function CreateAndLoginUserAsync() As Task
-
+        Dim user = New User(userName.Text)
+        IdentityConfig.Users.Create(user)
+        IdentityConfig.Logins.Add(New UserLogin(user.Id, ProviderName, ProviderAccountKey))
+        IdentityConfig.SignIn(Context, user.Id, New Claim() {}, False)
+        IdentityConfig.RedirectToReturnUrl(Request.QueryString("ReturnUrl"), Response)
     End Function
 
     Private Sub CreateAndLoginUser()
