@@ -131,7 +131,7 @@ Public Class Manage
         Dim message = If(IdentityConfig.Logins.Remove(User.Identity.GetUserId(), loginProvider, providerKey), "?m=RemoveLoginSuccess", [String].Empty)
         ' A Local login's provider key is the user name that keys its secret, so the stored
         ' password is deleted along with it.
-        If (loginProvider = "Local") Then
+        If (loginProvider = "Local") AndAlso message <> [String].Empty Then
             IdentityConfig.Secrets.Delete(providerKey)
         End If
         Response.Redirect("~/Account/Manage" & message)

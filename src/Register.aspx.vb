@@ -12,6 +12,7 @@ Public Class Register
     Inherits System.Web.UI.Page
 
     Protected Sub CreateUser(sender As Object, e As EventArgs)
+        If Not IsValid Then Return
         Dim newUserName = UserName.Text
 
         ' Add base login
@@ -24,7 +25,10 @@ Public Class Register
             ' newUser.Id.
             IdentityConfig.Users.Create(newUser)
 
-            IdentityConfig.Secrets.Create(New UserSecret(newUserName, Password.Text))
+            If Not IdentityConfig.Secrets.Create(New UserSecret(newUserName, Password.Text)) Then
+                ErrorMessage.Text = "Failed to set password"
+                Return
+            End If
             IdentityConfig.Logins.Add(New UserLogin(newUser.Id, "Local", newUserName))
 
             ' Sign-in user

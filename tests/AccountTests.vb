@@ -31,6 +31,7 @@ Public Class AccountTests
     <Fact>
     Public Sub RegisterSignsInAndManageShowsTheChangePasswordSection()
         Dim name = NewName()
+        Assert.Equal("/Account/Register.aspx", New Browser().Open("/Account/Register").Post("Register", "UserName", name, "Password", "a", "ConfirmPassword", "b").Address.AbsolutePath)
         Dim browser = Register(name, "first-pass")
         Assert.Equal("/Account/Manage", browser.Address.AbsolutePath)
         Assert.Contains("changePasswordUserName"">" & name & "<", browser.Page)
@@ -105,6 +106,10 @@ Public Class AccountTests
         Dim name = NewName()
         Dim browser = RegisterExternal("Microsoft", name).Post("Set Password", "password", "set-pass", "confirmPassword", "set-pass")
         Dim remove = Regex.Match(browser.Page, "<td>Local</td>\s*<td><input type=""submit"" name=""([^""]+)""").Groups(1).Value
+        Dim other = Register(NewName(), "other-pass")
+        other.Page = browser.Page
+        other.Post(Nothing, remove, "Remove")
+        Assert.True(SignsIn(name, "set-pass"))
         browser.Post(Nothing, remove, "Remove")
         Assert.Contains("The external login was removed.", browser.Page)
         Assert.DoesNotContain("<td>Local</td>", browser.Page)

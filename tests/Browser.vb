@@ -5,7 +5,7 @@ Imports System.Text.RegularExpressions
 ''' <summary>Goes to the started site as a browser does: cookies kept, redirects followed, forms posted with their hidden fields.</summary>
 Public Class Browser
     Private ReadOnly client As New HttpClient() With {
-        .BaseAddress = New Uri("http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("PORT"), "8080"))}
+        .BaseAddress = New Uri("http://127.0.0.1:8080")}
     Public Address As Uri, Page As String
 
     Public Function Open(path As String) As Browser
