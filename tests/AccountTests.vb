@@ -7,8 +7,8 @@ Public Class AccountTests
         Return "user" & Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
 
-    Private Shared Function Register(name As String, password As String) As Browser
-        Return New Browser().Open("/Account/Register").Post("Register", "UserName", name, "Password", password, "ConfirmPassword", password)
+    Private Shared Function Register(name As String, password As String, Optional confirm As String = Nothing) As Browser
+        Return New Browser().Open("/Account/Register").Post("Register", "UserName", name, "Password", password, "ConfirmPassword", If(confirm, password))
     End Function
 
     Private Shared Function SignIn(name As String, password As String, Optional path As String = "/Account/Login") As Browser
@@ -31,7 +31,7 @@ Public Class AccountTests
     <Fact>
     Public Sub RegisterSignsInAndManageShowsTheChangePasswordSection()
         Dim name = NewName()
-        Assert.Equal("/Account/Register.aspx", New Browser().Open("/Account/Register").Post("Register", "UserName", name, "Password", "a", "ConfirmPassword", "b").Address.AbsolutePath)
+        Assert.Equal("/Account/Register.aspx", Register(name, "a", "b").Address.AbsolutePath)
         Dim browser = Register(name, "first-pass")
         Assert.Equal("/Account/Manage", browser.Address.AbsolutePath)
         Assert.Contains("changePasswordUserName"">" & name & "<", browser.Page)
