@@ -34,13 +34,13 @@ Public Class Manage
     Protected Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
         If Not IsPostBack Then
             ' Determine the sections to render
-            Dim userLogin = IdentityConfig.Logins.GetProviderKey(User.Identity.GetUserId, "Local")
+            Dim localUserName = IdentityConfig.Logins.GetProviderKey(User.Identity.GetUserId, "Local")
             ' A "Local" login's provider key is the user name that keys the password secret. With
             ' no such login the user has no password yet, so only the set-password section is
             ' shown.
-            If Not (userLogin Is Nothing) Then
+            If localUserName IsNot Nothing Then
                 changePasswordHolder.Visible = True
-                changePasswordUserName.Text = userLogin
+                changePasswordUserName.Text = localUserName
             Else
                 setPassword.Visible = True
                 changePasswordHolder.Visible = False
@@ -51,7 +51,7 @@ Public Class Manage
             ' After a successful change the page redirects to itself with "m" set to a result
             ' code. On that reload the code is mapped to a message.
             Dim message As String = Request.QueryString("m")
-            If Not message Is Nothing Then
+            If message IsNot Nothing Then
                 ' Strip the query string from action
                 Form.Action = ResolveUrl("~/Account/Manage")
 
@@ -65,9 +65,9 @@ Public Class Manage
                     Case "RemoveLoginSuccess"
                         SuccessMessageText = "The external login was removed."
                     Case Else
-                        SuccessMessageText = [String].Empty
+                        SuccessMessageText = String.Empty
                 End Select
-                successMessage.Visible = Not [String].IsNullOrEmpty(SuccessMessageText)
+                successMessage.Visible = Not String.IsNullOrEmpty(SuccessMessageText)
             End If
         End If
     End Sub
@@ -79,7 +79,7 @@ Public Class Manage
     Protected Sub changePassword_Click(sender As Object, e As EventArgs)
         If IsValid Then
             ' Check if the old password was correct and get the secret record
-            Dim secret = TryCast(IdentityConfig.Secrets.Find(changePasswordUserName.Text), UserSecret)
+            Dim secret = IdentityConfig.Secrets.Find(changePasswordUserName.Text)
             If secret Is Nothing Then
                 FailureText.Text = "Error finding user"
                 Return
@@ -128,10 +128,10 @@ Public Class Manage
 
     Public Sub RemoveLogin(loginProvider As String, providerKey As String)
         ' A failed removal redirects with no code, so no message is shown.
-        Dim message = If(IdentityConfig.Logins.Remove(User.Identity.GetUserId(), loginProvider, providerKey), "?m=RemoveLoginSuccess", [String].Empty)
+        Dim message = If(IdentityConfig.Logins.Remove(User.Identity.GetUserId(), loginProvider, providerKey), "?m=RemoveLoginSuccess", String.Empty)
         ' A Local login's provider key is the user name that keys its secret, so the stored
         ' password is deleted along with it.
-        If (loginProvider = "Local") AndAlso message <> [String].Empty Then
+        If loginProvider = "Local" AndAlso message <> String.Empty Then
             IdentityConfig.Secrets.Delete(providerKey)
         End If
         Response.Redirect("~/Account/Manage" & message)
