@@ -8,15 +8,7 @@ Imports Microsoft.Owin.Security
 Public Class OpenAuthProvider
     Inherits System.Web.UI.UserControl
 
-    Private m_ReturnUrl As String
-    Property ReturnUrl() As String
-        Get
-            Return m_ReturnUrl
-        End Get
-        Set(value As String)
-            m_ReturnUrl = value
-        End Set
-    End Property
+    Property ReturnUrl As String
 
     ''' <summary>
     ''' Only a postback carrying a "provider" form field starts an external sign-in. Other postbacks
@@ -43,6 +35,6 @@ Public Class OpenAuthProvider
     Public Function GetProviderNames() As IEnumerable(Of String)
         ' Each external authentication type contributes its "AuthenticationType" property as the
         ' provider name.
-        Return Context.GetExternalAuthenticationTypes().[Select](Function(t) t.Properties("AuthenticationType").ToString())
+        Return Context.GetExternalAuthenticationTypes().Select(Function(t) t.Properties("AuthenticationType").ToString())
     End Function
 End Class
