@@ -14,8 +14,7 @@ Public Class RegisterExternalLogin
     ''' </summary>
     Property ProviderName() As String
         Get
-            Dim name = CStr(ViewState("ProviderName"))
-            Return If(name IsNot Nothing, name, String.Empty)
+            Return If(CStr(ViewState("ProviderName")), String.Empty)
         End Get
         Private Set(value As String)
             ViewState("ProviderName") = value
@@ -24,8 +23,7 @@ Public Class RegisterExternalLogin
 
     Property ProviderAccountKey() As String
         Get
-            Dim accountKey = CStr(ViewState("ProviderAccountKey"))
-            Return If(accountKey IsNot Nothing, accountKey, String.Empty)
+            Return If(CStr(ViewState("ProviderAccountKey")), String.Empty)
         End Get
         Private Set(value As String)
             ViewState("ProviderAccountKey") = value
@@ -88,13 +86,10 @@ Public Class RegisterExternalLogin
     End Function
 
     Private Sub CreateAndLoginUser()
-
         ' If a validator fails, no async task is queued and nothing is created.
-        If (Not IsValid) Then
-
+        If Not IsValid Then
             Return
         End If
-
 
         RegisterAsyncTask(New PageAsyncTask(AddressOf CreateAndLoginUserAsync))
     End Sub
